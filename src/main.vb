@@ -421,12 +421,12 @@ Module main
                 If CfgReader.BPXOUTPUT = True Then My.Computer.FileSystem.MoveFile(CStr(tempPath) & TempFName & ".bpx", OrigPath & "\" & OrigFNameONLY & CfgReader.BPXEXT, True)
 
                 If CfgReader.BPXOUTPUT = True And Not CfgReader.BPXEXT = ".bpx" Then
-                    Process.Start(mworkspace & "\editNC13.exe ", " """ & OrigPath & "\" & OrigFNameONLY & CfgReader.BPXEXT & """ ")
+                    Process.Start(mworkspace & "\editNC13.exe", " """ & OrigPath & "\" & OrigFNameONLY & CfgReader.BPXEXT & """ ")
                 End If
                 ' Both branches start editNC13 from the folder above the startup folder, passing
                 ' the moved file in quotes.
                 If CfgReader.BPXOUTPUT = True And CfgReader.BPXEXT = ".bpx" Then
-                    Process.Start(mworkspace & "\editNC13.exe ", " """ & OrigPath & "\" & OrigFNameONLY & CfgReader.BPXEXT & """ ")
+                    Process.Start(mworkspace & "\editNC13.exe", " """ & OrigPath & "\" & OrigFNameONLY & CfgReader.BPXEXT & """ ")
                 End If
                 ''''SAVE TMP AFTER PROCESSING IF NEED
                 If IO.File.Exists(CStr(tempPath) & TempFName & ".tmp") And InStr(CfgReader.CustomID, "DEBUGXT") > 0 Then
@@ -466,6 +466,11 @@ Module main
         ' Ends by killing the first process named BackplotX. DEBUGX runs leave through Exit Sub
         ' above instead.
         FileClose(1)
+        ' Mono keeps registry writes in memory for up to 3 seconds, so the editor overrides are
+        ' saved before the process kills itself.
+        For Each editorKey In {"Software\editNC11\backplot", "Software\editNC12\backplot"}
+            My.Computer.Registry.CurrentUser.OpenSubKey(editorKey)?.Flush()
+        Next
         Dim procs() As Process
         procs = Process.GetProcessesByName("BackplotX")
         procs(0).Kill()

@@ -1,8 +1,8 @@
 /* Stand-in for the editNC editor, the host program that starts BackplotX. The build puts it
-   beside BackplotX.exe as editNC13.exe; it is native because Mono names every other managed
-   process mono-sgen. With no argument it runs until it is ended, as the open editor does. With
-   a file argument it prints the path (backslashes read as slashes) and the file's text, as the
-   editor would open it. */
+   beside BackplotX.exe as editNC11.exe, editNC12.exe and editNC13.exe; it is native because Mono
+   names every other managed process mono-sgen. With no argument it runs until it is ended, as
+   the open editor does. With a file argument it prints the path (backslashes read as slashes)
+   and the file's text, as the editor would open it. */
 #include <stdio.h>
 #include <unistd.h>
 
