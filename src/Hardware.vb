@@ -8,10 +8,14 @@ Module Hardware
 
     Public Function IsProcessRunning(ByVal name As String) As Boolean
         For Each clsProcess As Process In Process.GetProcesses()
-            ' This is a case-sensitive prefix match, so "note" also matches "notepad".
-            If clsProcess.ProcessName.StartsWith(name) Then
-                Return True
-            End If
+            ' This is a case-sensitive prefix match, so "note" also matches "notepad". Under Mono a
+            ' process that ends before its name is read throws, and is passed over.
+            Try
+                If clsProcess.ProcessName.StartsWith(name) Then
+                    Return True
+                End If
+            Catch ex As InvalidOperationException
+            End Try
         Next
         Return False
     End Function
