@@ -40,9 +40,8 @@ Public Class EditorTests
 
     ''' <summary>Answers the per-line formatting dialogs with the keys given, one a dialog.</summary>
     Private Shared Function AnswerDialogs(ByVal keys As String) As String
-        Dim script = "for k in " & keys & "; do id=$(timeout 60 xdotool search --sync --name Formatting | head -n 1); [ -n ""$id"" ] || exit 1; " &
-                     "xdotool windowfocus --sync $id key $k && echo answered $k; " &
-                     "for i in $(seq 50); do xdotool getwindowname $id >/dev/null 2>&1 || break; sleep 0.2; done; done"
+        Dim script = "for k in " & keys & "; do id=$(timeout 60 xdotool search --sync --onlyvisible --name Formatting | head -n 1); [ -n ""$id"" ] || exit 1; " &
+                     "for i in $(seq 40); do xdotool getwindowname $id >/dev/null 2>&1 || break; xdotool key --window $id $k 2>/dev/null; sleep 0.5; done; echo answered $k; done"
         Using xdotool = Process.Start(New ProcessStartInfo("bash", "-c '" & script & "'") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Dim answered = xdotool.StandardOutput.ReadToEnd()
             xdotool.WaitForExit()
