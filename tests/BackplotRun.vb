@@ -23,7 +23,7 @@ Public Class BackplotRun
 
     ''' <summary>Writes the post and the input, runs BackplotX on them and returns its exit code.</summary>
     Public Function Run(ByVal post As String, ByVal input As String, Optional ByVal outputName As String = "part.tmp",
-                        Optional ByVal whileRunning As Action(Of Process) = Nothing) As Integer
+                        Optional ByVal whileRunning As Action = Nothing) As Integer
         Dim postPath = Path.Combine(ExeFolder, "posts", postName)
         File.WriteAllText(postPath, post)
         File.WriteAllText(Path.Combine(Temp, "part.tmp"), input)
@@ -36,7 +36,7 @@ Public Class BackplotRun
             Using backplot = Process.Start(info)
                 Dim out = backplot.StandardOutput.ReadToEndAsync()
                 Dim err = backplot.StandardError.ReadToEndAsync()
-                If whileRunning IsNot Nothing Then whileRunning(backplot)
+                If whileRunning IsNot Nothing Then whileRunning()
                 If Not backplot.WaitForExit(120000) Then backplot.Kill()
                 Output = out.Result
                 Errors = err.Result

@@ -55,7 +55,7 @@ Public Class EditorTests
     Public Sub DebugModeAsksForEachLineUntilNoAndSavesNextToTheSource(ByVal id As String, ByVal copiesInput As Boolean)
         Using run As New BackplotRun()
             Dim answered As String = Nothing
-            Assert.Equal(0, run.Run(Post.Replace("1001", id), SourceProgram(run), whileRunning:=Sub(backplot) answered = AnswerDialogs("Return n")))
+            Assert.Equal(0, run.Run(Post.Replace("1001", id), SourceProgram(run), whileRunning:=Sub() answered = AnswerDialogs("Return n")))
             Assert.Equal("answered Return" & vbLf & "answered n" & vbLf, answered)
             Assert.Contains("INPUT FILE = part.tmp", run.Errors)
             Assert.Contains("COMPLETED SUCCESSFULLY", run.Errors)
