@@ -52,8 +52,8 @@ Module CfgReader
     Public charformat2(36) As String    'bug fix -changed 25 to 36 11/15/23
     Public charmath(36) As String       'bug fix -changed 25 to 36 11/15/23
 
-    Public regexstr(200) As String     'regular expression strings (ucbrowse compliant)
-    Public regexreplace(200) As String
+    Public regexstr(400) As String     'regular expression strings (ucbrowse compliant)
+    Public regexreplace(400) As String
 
     Public gcodereplace(200) As String
     Public mcodereplace(200) As String
@@ -101,8 +101,8 @@ Module CfgReader
         ' Every call clears this flag, whatever the line holds.
         ClipBoardON = False
 
-        ' On an empty line this loop does not run, so cfgnum and cfgstring keep the previous
-        ' call's values and that case runs again.
+        ' A line with nothing between its delimiters, such as "? ", runs no case.
+        cfgnum = -1
         For Each cfgln1 In sr
             Console.WriteLine(cfgln1)
             'initialize cfg variables
@@ -157,15 +157,17 @@ REDOSWITCH:
                 'string conversion rules
                 If InStr(cfgstring, ",") > 0 And cfgstring <> "" Then
                     cfgstring = Trim(cfgstring)
-                    ' Chars(0) throws on an empty string, so these rules need a value. With a
-                    ' comma the format is the text after it: "X, 0.000" gives "X" and "0.000".
+                    ' With a comma the format is the text after it: "X, 0.000" gives "X" and
+                    ' "0.000".
                     firstchar(cfgnum) = CStr(cfgstring.Chars(0))
                     i = InStr(cfgstring, ",")
                     charformat(cfgnum) = Trim(Right(cfgstring, Len(cfgstring) - i))
                     charformat2(cfgnum) = charformat(cfgnum)
                 Else
                     cfgstring = Trim(cfgstring)
-                    firstchar(cfgnum) = CStr(cfgstring.Chars(0))
+                    ' Left gives "" for a rule without a value, which then takes the default
+                    ' format.
+                    firstchar(cfgnum) = Left(cfgstring, 1)
                     charformat(cfgnum) = cfgstring
                     ' Without a comma every occurrence of the first character is removed, so
                     ' "X0.000" gives "0.000".
@@ -191,7 +193,7 @@ REDOSWITCH:
                     charformat(cfgnum) = Replace(charformat(cfgnum), firstchar(cfgnum), "")
                     charformat2(cfgnum) = charformat(cfgnum)
                 Else
-                    firstchar(cfgnum) = CStr(cfgstring.Chars(0))
+                    firstchar(cfgnum) = Left(cfgstring, 1)
                     charformat(cfgnum) = cfgstring
                     charformat(cfgnum) = Replace(charformat(cfgnum), firstchar(cfgnum), "")
                     charformat2(cfgnum) = charformat(cfgnum)
@@ -349,8 +351,7 @@ REDOSWITCH:
             Case 100 To 499
                 'regular expression search & replace macros
                 rscnt1 = rscnt1 + 1
-                ' The slot is cfgnum - 99, so 100 maps to 1 and 299 to 200. Only 100 to 299 fit
-                ' the 200-entry arrays; higher numbers index past the end.
+                ' The slot is cfgnum - 99, so 100 maps to 1 and 499 to 400.
                 regexstr(CInt(cfgnum - 100 + 1)) = ""
                 regexreplace(CInt(cfgnum - 100 + 1)) = ""
                 If cfgnum >= 100 And cfgnum <= 499 And InStr(cfgln, ".") < 6 And

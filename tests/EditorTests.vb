@@ -28,11 +28,11 @@ Public Class EditorTests
     <InlineData("1001", Nothing)>
     Public Sub ShowsTheResellerNoticeUnlessTheIdIsNumeric(ByVal id As String, ByVal notice As String)
         Using run As New BackplotRun()
-            run.Run("0. Reseller ID? " & id & vbLf, "G0 X0" & vbLf)
+            run.Run("0. Reseller ID? " & id & vbLf & "? " & vbLf, "G0 X0" & vbLf)
             If notice Is Nothing Then
                 Assert.DoesNotContain("Powered by", run.Errors)
             Else
-                Assert.Contains("Powered by", run.Errors)
+                Assert.Single(Text.RegularExpressions.Regex.Matches(run.Errors, "Powered by"))
                 Assert.Contains(notice, run.Errors)
             End If
         End Using

@@ -21,6 +21,8 @@ Public Class FormatTests
     <InlineData("70. Bypassed? Y", "RPXBYPASSED|RPXHEADERSTART|C=3|S=4|E=5|B=6|RPXHEADEREND|1:|2:G0 X0 Y0|3:G01 X10|4:SX20|5:EX30|6:BX40|7:G0 Z5||")>
     <InlineData("69. Synch? N", "|G0 X0 Y0|G01 X10|SX20|EX30|BX40|G0 Z5||")>
     <InlineData("72. Header ends at? X20", "RPXHEADERSTART|C=0|S=4|E=5|B=6|RPXHEADEREND|1:|2:|3:|4:SX20|5:EX30|6:BX40|7:G0 Z5||")>
+    <InlineData("499. Last regular expression? X40, X44", "RPXHEADERSTART|C=3|S=4|E=5|B=6|RPXHEADEREND|1:|2:G0 X0 Y0|3:G01 X10|4:SX20|5:EX30|6:BX44|7:G0 Z5||")>
+    <InlineData("9. I word without a value?", "RPXHEADERSTART|C=3|S=4|E=5|B=6|RPXHEADEREND|1:|2:G0 X0 Y0|3:G01 X10|4:SX20|5:EX30|6:BX40|7:G0 Z5||")>
     Public Sub WritesTheBpxThroughThePostsRules(ByVal postLine As String, ByVal expected As String)
         Using run As New BackplotRun()
             Assert.Equal(137, run.Run(Post & postLine & vbLf, Input))
