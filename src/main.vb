@@ -80,6 +80,10 @@ Module main
 
             Dim msgR As Integer
 
+            ' The arc maths writes numbers as text and reads them back with Val, which takes only
+            ' "." as the decimal separator, so the program runs in the invariant culture.
+            Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+
             workspace = Application.StartupPath
             Dim exePath As String = Application.ExecutablePath
             ' Removing "\BackplotX" gives the parent folder when installed in a BackplotX
@@ -87,12 +91,11 @@ Module main
             mworkspace = Replace(Application.StartupPath, "\BackplotX", "")
 
             ' Processing continues only while an editNC editor process is running. Otherwise a
-            ' 2-second system-modal notice is shown and the first process named BackplotX is
-            ' killed.
+            ' 2-second system-modal notice is shown and this process is killed.
             If Not (exitoff And (Hardware.IsProcessRunning("editNC") Or Hardware.IsProcessRunning("editNC11") Or Hardware.IsProcessRunning("editNC12") Or Hardware.IsProcessRunning("editNC13"))) AndAlso Not emerge Then
                 ErrorLevel = 0
                 CreateObject("WScript.Shell").Popup("BackplotX™" & vbCrLf & "(C)opyright 2025 JalleTec LLC" & vbCrLf & "www.jalleTec.example", 2, "BackPlotX Exception Error" & Str(ErrorLevel) & "          ", 4096)
-                Process.GetProcessesByName("BackplotX")(0).Kill()
+                Process.GetCurrentProcess().Kill()
             End If
 
             sw1.Restart()
@@ -307,15 +310,15 @@ Module main
                 If Parse.SubContent Then
                     Dim SubCNT4 As Integer = 1
                     Do
-                        ' StringBuilder.Replace swaps every occurrence at once. Later passes
-                        ' change text only if an inserted body calls the same number again. Bodies
-                        ' are inserted in ascending number order, so a call to a higher number
-                        ' inside a body is expanded later if that number is in use.
+                        ' Each pass replaces every call at once; a call to P1 leaves M98 P12 alone.
+                        ' Later passes change text only if an inserted body calls the same number
+                        ' again. Bodies are inserted in ascending number order, so a call to a
+                        ' higher number inside a body is expanded later if that number is in use.
                         If Parse.SubStr(SubCNT4) <> "" And SubPUse(SubCNT4) <> 0 Then
                             For x = 1 To SubPUse(SubCNT4)
                                 Parse.SubStr(SubCNT4) = Trim(Parse.SubStr(SubCNT4))
-                                OUTSTR.Replace("M98P" & Trim(Str(SubCNT4)), Trim(Parse.SubStr(SubCNT4)))
-                                OUTSTR.Replace("M98 P" & Trim(Str(SubCNT4)), Trim(Parse.SubStr(SubCNT4)))
+                                OUTSTR = New StringBuilder(Regex.Replace(OUTSTR.ToString(), "M98P" & Trim(Str(SubCNT4)) & "(?!\d)", Function(m) Trim(Parse.SubStr(SubCNT4))))
+                                OUTSTR = New StringBuilder(Regex.Replace(OUTSTR.ToString(), "M98 P" & Trim(Str(SubCNT4)) & "(?!\d)", Function(m) Trim(Parse.SubStr(SubCNT4))))
                                 If InStr(CfgReader.CustomID, "DEBUGX") > 0 Then CreateObject("WScript.Shell").Popup("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "Sub" & Str(SubCNT4) & vbCrLf & Parse.SubStr(SubCNT4), 2, "BackPlotX™ Sub String Formatting", 4096)
                             Next x
                         End If
@@ -346,7 +349,7 @@ Module main
                 Dim encoding = New System.Text.UTF8Encoding(False)
                 Dim dxfP As New IO.FileInfo(cl0)
                 Dim dp As String = dxfP.DirectoryName
-                Dim dxfoutputF As String = dp & "\" & TempFName & ".dxf1"
+                Dim dxfoutputF As String = CStr(tempPath) & TempFName & ".dxf1"
                 Dim dxfoutput As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(dxfoutputF, False, encoding)
                 dxfoutput.WriteLine("999")
                 dxfoutput.WriteLine("BACKPLOTX DXF")
@@ -416,7 +419,9 @@ Module main
 
             If IO.File.Exists(cl2) Or IO.File.Exists(CStr(tempPath) & TempFName & ".dxf1") Then 'the process io file is by pass the cfg file.
 
-                If InStr(CfgReader.CustomID, "DEBUGX") > 0 Then My.Computer.FileSystem.MoveFile(CStr(tempPath) & TempFName & ".bpx", OrigPath & "\" & OrigFNameONLY & ".bpx", True)
+                ' With the save on, the move below still needs the .bpx, so debug copies it.
+                If InStr(CfgReader.CustomID, "DEBUGX") > 0 And Not CfgReader.BPXOUTPUT Then My.Computer.FileSystem.MoveFile(CStr(tempPath) & TempFName & ".bpx", OrigPath & "\" & OrigFNameONLY & ".bpx", True)
+                If InStr(CfgReader.CustomID, "DEBUGX") > 0 And CfgReader.BPXOUTPUT Then My.Computer.FileSystem.CopyFile(CStr(tempPath) & TempFName & ".bpx", OrigPath & "\" & OrigFNameONLY & ".bpx", True)
                 ''''SAVE BPX AFTER PROCESSING IF REQUESTED
                 If CfgReader.BPXOUTPUT = True Then My.Computer.FileSystem.MoveFile(CStr(tempPath) & TempFName & ".bpx", OrigPath & "\" & OrigFNameONLY & CfgReader.BPXEXT, True)
 
@@ -463,8 +468,7 @@ Module main
             Application.Exit()
             Exit Sub
         End If
-        ' Ends by killing the first process named BackplotX. DEBUGX runs leave through Exit Sub
-        ' above instead.
+        ' Ends by killing its own process. DEBUGX runs leave through Exit Sub above instead.
         FileClose(1)
         ' Mono keeps registry writes in memory for up to 3 seconds, so the editor overrides are
         ' saved before the process kills itself.
@@ -472,7 +476,7 @@ Module main
             My.Computer.Registry.CurrentUser.OpenSubKey(editorKey)?.Flush()
         Next
         Dim procs() As Process
-        procs = Process.GetProcessesByName("BackplotX")
+        procs = {Process.GetCurrentProcess()}
         procs(0).Kill()
         Application.Exit()
 

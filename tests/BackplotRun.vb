@@ -2,8 +2,9 @@
 
 ''' <summary>
 ''' Runs BackplotX.exe as its own process, the way the editor starts it: the input in a new temp
-''' folder (TMPDIR and the working folder), a new HOME, MONO_IOMAP=all, and the display that the
-''' tests run under. The editor stand-in runs until Dispose unless no editor is named.
+''' folder (TMPDIR and, unless another is set, the working folder), a new HOME, MONO_IOMAP=all, the
+''' locale given, if any, and the display that the tests run under. The editor stand-in runs until
+''' Dispose unless no editor is named.
 ''' </summary>
 Public Class BackplotRun
     Implements IDisposable
@@ -12,6 +13,8 @@ Public Class BackplotRun
         .Cast(Of Reflection.AssemblyMetadataAttribute)().First(Function(a) a.Key = "BackplotXFolder").Value
     Public ReadOnly Temp As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "bpx-" & Guid.NewGuid().ToString("N"))).FullName
     Public Home As String = Directory.CreateDirectory(Path.Combine(Temp, "home")).FullName
+    Public WorkingFolder As String = Temp
+    Public Locale As String
     Public Output As String
     Public Errors As String
     Private ReadOnly editor As Process
@@ -28,10 +31,11 @@ Public Class BackplotRun
         File.WriteAllText(postPath, post)
         File.WriteAllText(Path.Combine(Temp, "part.tmp"), input)
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(ExeFolder, "BackplotX.exe") & """ part.tmp/" & postName & "/" & outputName) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = Temp}
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = WorkingFolder}
         info.EnvironmentVariables("TMPDIR") = Temp & "/"
         info.EnvironmentVariables("HOME") = Home
         info.EnvironmentVariables("MONO_IOMAP") = "all"
+        If Locale IsNot Nothing Then info.EnvironmentVariables("LC_ALL") = Locale
         Try
             Using backplot = Process.Start(info)
                 Dim out = backplot.StandardOutput.ReadToEndAsync()

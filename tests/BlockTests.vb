@@ -3,9 +3,10 @@ Public Class BlockTests
     Private Const Post As String = "0. ID? 1" & vbLf & "67. Regex? Y" & vbLf & "68. Strings? Y" & vbLf
 
     ''' <summary>Runs the program with the DXF export on and lists the entities of Desktop/part.dxf, one line each.</summary>
-    Private Shared Function DxfEntities(ByVal postLines As String, ByVal program As String) As String()
+    Private Shared Function DxfEntities(ByVal postLines As String, ByVal program As String, Optional ByVal setUp As Action(Of BackplotRun) = Nothing) As String()
         Using run As New BackplotRun()
             Directory.CreateDirectory(Path.Combine(run.Home, "Desktop"))
+            setUp?.Invoke(run)
             run.Run(Post & "66. DXF? Y" & vbLf & postLines, program)
             Dim lines = File.ReadAllLines(Path.Combine(run.Home, "Desktop", "part.dxf"))
             Dim entities As New List(Of String)
@@ -54,6 +55,15 @@ Public Class BlockTests
     End Sub
 
     <Fact>
+    Public Sub ExportsTheSameDxfUnderACommaLocaleAndFromAnotherFolder()
+        Assert.Equal({"POINT 10=5 20=5 30=0", "ARC 10=10 20=13.66 30=0 40=10 50=300 51=240"},
+                     DxfEntities("", "G0 X5 Y5 Z0" & vbLf & "G2 X15 Y5 R-10", Sub(run)
+                                                                               run.Locale = "de_DE.UTF-8"
+                                                                               run.WorkingFolder = run.Home
+                                                                           End Sub))
+    End Sub
+
+    <Fact>
     Public Sub PutsLatheEntitiesOnYZero()
         Dim program = String.Join(vbLf, "G0 X0 Y7 Z0", "G1 X10 Y3 Z-5", "G18 G3 X20 Z-15 R10")
         Assert.Equal({
@@ -64,10 +74,10 @@ Public Class BlockTests
 
     <Fact>
     Public Sub MergesSubprogramCallsIntoTheBpx()
-        Dim program = String.Join(vbLf, "G0 X0 Y0", "M98 P100", "G0 X50", "M98 P100", "M98 P200", "M30", "O100", "G1 X10 (SIDE)", "G1 Y10", "M99")
+        Dim program = String.Join(vbLf, "G0 X0 Y0", "M98 P100", "G0 X50", "M98 P1", "M98 P100", "M98 P200", "M30", "O1", "G1 Z-1", "M99", "O100", "G1 X10 (SIDE)", "G1 Y10", "M99")
         Using run As New BackplotRun()
             Assert.Equal(137, run.Run(Post & "64. Merge? Y" & vbLf & "69. Synch? N" & vbLf, program))
-            Assert.Equal(String.Join(vbCrLf, "G0 X0 Y0", "G1 X10 (SIDE)", "G1 Y10", "G0 X50", "G1 X10 (SIDE)", "G1 Y10", "M98 P200", "M30", "O100", "G1 X10 (SIDE)", "G1 Y10", "M99", "") & vbLf,
+            Assert.Equal(String.Join(vbCrLf, "G0 X0 Y0", "G1 X10 (SIDE)", "G1 Y10", "G0 X50", "G1 Z-1", "G1 X10 (SIDE)", "G1 Y10", "M98 P200", "M30", "O1", "G1 Z-1", "M99", "O100", "G1 X10 (SIDE)", "G1 Y10", "M99", "") & vbLf,
                          run.ReadTemp("part.bpx"))
         End Using
     End Sub

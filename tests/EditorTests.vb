@@ -50,12 +50,13 @@ Public Class EditorTests
     End Function
 
     <Theory>
-    <InlineData("DEBUGX", False)>
-    <InlineData("DEBUGXT", True)>
-    Public Sub DebugModeAsksForEachLineUntilNoAndSavesNextToTheSource(ByVal id As String, ByVal copiesInput As Boolean)
+    <InlineData("DEBUGX", False, "")>
+    <InlineData("DEBUGXT", True, "")>
+    <InlineData("DEBUGX", False, "71. Save? Y")>
+    Public Sub DebugModeAsksForEachLineUntilNoAndSavesNextToTheSource(ByVal id As String, ByVal copiesInput As Boolean, ByVal postLine As String)
         Using run As New BackplotRun()
             Dim answered As String = Nothing
-            Assert.Equal(0, run.Run(Post.Replace("1001", id), SourceProgram(run), whileRunning:=Sub() answered = AnswerDialogs("Return n")))
+            Assert.Equal(0, run.Run(Post.Replace("1001", id) & postLine & vbLf, SourceProgram(run), whileRunning:=Sub() answered = AnswerDialogs("Return n")))
             Assert.Equal("answered Return" & vbLf & "answered n" & vbLf, answered)
             Assert.Contains("INPUT FILE = part.tmp", run.Errors)
             Assert.Contains("COMPLETED SUCCESSFULLY", run.Errors)
