@@ -283,9 +283,9 @@ Module Math
 
             angle = angletmp
 
-            ' This is the distance from the centre to the chord midpoint. It needs |R| >= chord/2,
-            ' or the square-root argument goes negative.
-            radius_eq = Val(System.Math.Sqrt(((Val(rvalue)) ^ 2.0#) - ((chord / 2) ^ 2.0#)))
+            ' This is the distance from the centre to the chord midpoint. A chord that rounding
+            ' makes a little longer than 2R gives 0, the semicircle, rather than a negative root.
+            radius_eq = Val(System.Math.Sqrt(System.Math.Max(0, ((Val(rvalue)) ^ 2.0#) - ((chord / 2) ^ 2.0#))))
 
             ' xdpth is the arc height over the chord midpoint. For R 5 and chord 8: radius_eq is 3
             ' and xdpth is 2.
@@ -456,7 +456,7 @@ Module Math
 
             angle = angletmp
 
-            radius_eq = Val(System.Math.Sqrt(((Val(rvalue)) ^ 2.0#) - ((chord / 2) ^ 2.0#)))
+            radius_eq = Val(System.Math.Sqrt(System.Math.Max(0, ((Val(rvalue)) ^ 2.0#) - ((chord / 2) ^ 2.0#))))
 
             xdpth = System.Math.Abs(Val(rvalue)) - radius_eq
 
@@ -550,6 +550,8 @@ Module Math
 
             If gboolean(3) Then xdptr = (-1 * xdptr)
             If gboolean(3) Then zdptr = (-1 * zdptr)
+            If Val(rvalue) < 0 Then xdptr = (-1 * xdptr)
+            If Val(rvalue) < 0 Then zdptr = (-1 * zdptr)
 
             If gboolean(2) Or gboolean(3) Then PtX = Val(xvalue) + xdist + xdptr
             If gboolean(2) Or gboolean(3) Then PtZ = Val(zvalue) + zdist + zdptr
@@ -576,6 +578,9 @@ Module Math
             arcsweep = GetAngle(xvalueold, zvalueold, xvalue, zvalue, arcxc, arczc)
             arcsweep = 180 - (Val(arcsweep) * 2)
 
+            If Val(rvalue) < 0 Then
+                arcsweep = 360 - Val(arcsweep)
+            End If
 
             arcsweep = arcsweep
             StrContent2 = firstchar(9) + Str(arcxc) + Spaces + firstchar(11) + Str(arczc)
@@ -601,7 +606,7 @@ Module Math
 
             angle = angletmp
 
-            radius_eq = Val(System.Math.Sqrt(((Val(rvalue)) ^ 2.0#) - ((chord / 2) ^ 2.0#)))
+            radius_eq = Val(System.Math.Sqrt(System.Math.Max(0, ((Val(rvalue)) ^ 2.0#) - ((chord / 2) ^ 2.0#))))
 
             xdpth = System.Math.Abs(Val(rvalue)) - radius_eq
 
@@ -689,6 +694,8 @@ Module Math
 
             If gboolean(3) Then xdptr = (-1 * xdptr)
             If gboolean(3) Then ydptr = (-1 * ydptr)
+            If Val(rvalue) < 0 Then xdptr = (-1 * xdptr)
+            If Val(rvalue) < 0 Then ydptr = (-1 * ydptr)
 
             If gboolean(2) Or gboolean(3) Then PtY = Val(yvalue) + xdist + xdptr
             If gboolean(2) Or gboolean(3) Then PtZ = Val(zvalue) + ydist + ydptr
@@ -702,6 +709,11 @@ Module Math
 
             Nullstring = CircleCenter(Val(Pt1Y), Val(Pt1Z), Val(Pt2Y), Val(Pt2Z), Val(Pt3Y), Val(Pt3Z), System.Math.Abs(Val(rvalue)))
 
+            ' CircleCenter stores the two centre coordinates in arcxc and arcyc whatever the
+            ' plane. This moves them into the Y and Z fields.
+            arczc = arcyc
+            arcyc = arcxc
+
             arcxc = Format(arcxc, charformat(9))
             arcyc = Format(arcyc, charformat(10))
             arczc = Format(arczc, charformat(11))
@@ -711,8 +723,8 @@ Module Math
             kword = firstchar(11) & Str(arczc)
             ivalue = arcxc
             jvalue = arcyc
-            kvalue = arcyc
-            arcsweep = GetAngle(yvalueold, zvalueold, yvalue, yvalue, arcyc, arczc)
+            kvalue = arczc
+            arcsweep = GetAngle(yvalueold, zvalueold, yvalue, zvalue, arcyc, arczc)
 
             arcsweep = 180 - (Val(arcsweep) * 2)
 
@@ -723,11 +735,6 @@ Module Math
             arcsweep = arcsweep
             StrContent2 = firstchar(10) & Str(arcyc) & Spaces & firstchar(11) & Str(arczc)
             StrContent2 = StrContent2
-
-            ' CircleCenter stores the two centre coordinates in arcxc and arcyc whatever the
-            ' plane. This moves them into the Y and Z fields.
-            arczc = arcyc
-            arcyc = arcxc
         End If
     End Function
 
