@@ -67,10 +67,10 @@ Module CLReader
 		Dim Pointer, count As Integer
 		
 		count = 1
-		' Two-character windows are compared from position 2, so a delimiter starting at the first
-		' character is never counted.
-		For Pointer = 2 To Len(txt)
-			If (Mid(txt,Pointer, 2) = delim) Then count = count + 1
+		' Windows as long as the delimiter are compared from the first character, so "/a/b" gives
+		' 3, with the empty text before the first slash as entry 1.
+		For Pointer = 1 To Len(txt)
+			If (Mid(txt,Pointer, Len(delim)) = delim) Then count = count + 1
 		Next Pointer
 		NumEntries = count
 	End Function

@@ -50,6 +50,8 @@ Module Hardware
 
 
         'Return the string containing the drive information.
+        ' A drive that is not ready, such as an empty card reader, has no serial number to read.
+        If Not objDrive.IsReady Then Return "Drive " & objDrive.DriveLetter & ": - " & strDrive
         Return "Drive " & objDrive.DriveLetter & ": - " & strDrive & "<BR>" & "SN: " & objDrive.SerialNumber
     End Function
 
