@@ -5,8 +5,6 @@ Imports System.Text
 Imports Microsoft.VisualBasic.FileIO
 Imports System.Diagnostics
 
-Imports rpp
-
 
 ''BEGIN INPUT PARAMETERS AND PASS THEM TO PARSECODE
 Module main
@@ -65,13 +63,8 @@ Module main
             Dim emerge As Boolean = False
             Dim sw1 As New Stopwatch()
             Dim sw2 As New Stopwatch()
-            Dim swA As New Stopwatch()
             Dim sw3 As New Stopwatch()
             Dim sw4 As New Stopwatch()
-            Dim swA2 As New Stopwatch()
-            Dim sw3A As New Stopwatch()
-            Dim sw4A As New Stopwatch()
-            Dim sa(9999) As String
             Dim line As String
             Dim linecnt As Long
             Dim reader As System.IO.StreamReader
@@ -85,7 +78,6 @@ Module main
             Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
 
             workspace = Application.StartupPath
-            Dim exePath As String = Application.ExecutablePath
             ' Removing "\BackplotX" gives the parent folder when installed in a BackplotX
             ' subfolder. editNC13.exe is started from there.
             mworkspace = Replace(Application.StartupPath, "\BackplotX", "")
@@ -118,7 +110,7 @@ Module main
             ''Global Variable
             TempFName = tmpFName
 
-            Dim postpath As String = workspace & "\posts\" & CStr(cl1)
+            Dim postpath As String = workspace & "\posts\" & cl1
             sw2.Restart()
             ' File number 1 stays open until one of the FileClose(1) calls near the end. Only
             ' lines containing "?" reach CfgParse.
@@ -133,12 +125,11 @@ Module main
             Loop
             sw2.Stop()
 
-            If InStr(CfgReader.CustomID, "DEBUGX") > 0 Then CreateObject("WScript.Shell").Popup("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "INPUT FILE = " & cl0 & vbCrLf & "CFG FILE = " & cl1 & vbCrLf & "OUTPUT FILE = " & cl2, 2, "BackPlotX™ DEBUG", 4096)
+            If InStr(CfgReader.CustomID, "DEBUGX") > 0 Then CreateObject("WScript.Shell").Popup("Formatted by <" & cl1 & ">" & vbCrLf & vbCrLf & "INPUT FILE = " & cl0 & vbCrLf & "CFG FILE = " & cl1 & vbCrLf & "OUTPUT FILE = " & cl2, 2, "BackPlotX™ DEBUG", 4096)
 
             If Not IO.File.Exists(iStr) Then iStr = CStr(tempPath & tmpFName) & ".RPIN"
             reader = New System.IO.StreamReader(iStr)
             writer = New System.IO.StreamWriter(iStrBPX)
-            Dim sublog As New StringBuilder
             Dim OUTSTR As New StringBuilder
             Dim BPXC As Long = 0
             Dim BPXS As Long = 0
@@ -157,11 +148,10 @@ Module main
 
                 ' GetAsyncKeyState is nonzero when the key is down or was pressed since the
                 ' previous poll. No skips the rest of the loop, so the line just read is left out
-                ' of the output. Yes stops reading and writes what was built so far. 4 + "4096" is
-                ' Yes/No plus system-modal, 4100.
+                ' of the output. Yes stops reading and writes what was built so far.
                 If XPressed Then
                     msgR = MsgBox("X Escape Key Pressed, Do you want to Exit?" & vbCrLf & vbCrLf &
-                          Space(30) & "Reading Line#" & Str(linecnt), 4 + "4096", "BackPlotX Powered by BackplotX IS RUNNING")
+                          Space(30) & "Reading Line#" & Str(linecnt), MsgBoxStyle.YesNo Or MsgBoxStyle.SystemModal, "BackPlotX Powered by BackplotX IS RUNNING")
 
                     Select Case msgR
                         Case MsgBoxResult.No
@@ -283,7 +273,7 @@ Module main
                         out2 = out2 & vbCrLf
                     End If
 
-                    msgR = MsgBox("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "Original " & Str(linecnt) & ": " & Parse.original & vbCrLf & vbCrLf & "RunScan(1) = " & out1 & "RunScan(2) = " & out2 & vbCrLf & "CONTINUE?", 4 + "4096", "BackPlotX™ Formatting")
+                    msgR = MsgBox("Formatted by <" & cl1 & ">" & vbCrLf & vbCrLf & "Original " & Str(linecnt) & ": " & Parse.original & vbCrLf & vbCrLf & "RunScan(1) = " & out1 & "RunScan(2) = " & out2 & vbCrLf & "CONTINUE?", MsgBoxStyle.YesNo Or MsgBoxStyle.SystemModal, "BackPlotX™ Formatting")
 
                     Select Case msgR
                         Case MsgBoxResult.No
@@ -319,7 +309,7 @@ Module main
                                 Parse.SubStr(SubCNT4) = Trim(Parse.SubStr(SubCNT4))
                                 OUTSTR = New StringBuilder(Regex.Replace(OUTSTR.ToString(), "M98P" & Trim(Str(SubCNT4)) & "(?!\d)", Function(m) Trim(Parse.SubStr(SubCNT4))))
                                 OUTSTR = New StringBuilder(Regex.Replace(OUTSTR.ToString(), "M98 P" & Trim(Str(SubCNT4)) & "(?!\d)", Function(m) Trim(Parse.SubStr(SubCNT4))))
-                                If InStr(CfgReader.CustomID, "DEBUGX") > 0 Then CreateObject("WScript.Shell").Popup("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "Sub" & Str(SubCNT4) & vbCrLf & Parse.SubStr(SubCNT4), 2, "BackPlotX™ Sub String Formatting", 4096)
+                                If InStr(CfgReader.CustomID, "DEBUGX") > 0 Then CreateObject("WScript.Shell").Popup("Formatted by <" & cl1 & ">" & vbCrLf & vbCrLf & "Sub" & Str(SubCNT4) & vbCrLf & Parse.SubStr(SubCNT4), 2, "BackPlotX™ Sub String Formatting", 4096)
                             Next x
                         End If
                         SubCNT4 = SubCNT4 + 1
@@ -347,8 +337,6 @@ Module main
                 ' UTF-8 without a byte order mark. The file is group-code/value pairs: a 999
                 ' comment, then one ENTITIES section closed by ENDSEC and EOF.
                 Dim encoding = New System.Text.UTF8Encoding(False)
-                Dim dxfP As New IO.FileInfo(cl0)
-                Dim dp As String = dxfP.DirectoryName
                 Dim dxfoutputF As String = CStr(tempPath) & TempFName & ".dxf1"
                 Dim dxfoutput As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(dxfoutputF, False, encoding)
                 dxfoutput.WriteLine("999")
@@ -390,11 +378,11 @@ Module main
                     ' system.
                     If IO.File.Exists(CStr(tempPath) & TempFName & ".rpin") Then My.Computer.FileSystem.DeleteFile(cl2, UIOption.OnlyErrorDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
 
-                    CreateObject("WScript.Shell").Popup("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "Clipboard Text Available to Paste", 2, "BackPlotX™ Clipboard Utility", 4096)
+                    CreateObject("WScript.Shell").Popup("Formatted by <" & cl1 & ">" & vbCrLf & vbCrLf & "Clipboard Text Available to Paste", 2, "BackPlotX™ Clipboard Utility", 4096)
 
                 Else
                     My.Computer.Clipboard.Clear()
-                    CreateObject("WScript.Shell").Popup("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "Clipboard Text EMPTY", 2, "BackPlotX™ Clipboard Utility", 4096)
+                    CreateObject("WScript.Shell").Popup("Formatted by <" & cl1 & ">" & vbCrLf & vbCrLf & "Clipboard Text EMPTY", 2, "BackPlotX™ Clipboard Utility", 4096)
                 End If
             End If
 
@@ -413,7 +401,7 @@ Module main
                 ' Also true for an empty string.
                 If Parse.showoutput = Nothing Then
                     ''ONLY IF SHOW PARAMETER IS ON DOES MSGBOX DISPLAY
-                    CreateObject("WScript.Shell").Popup("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "Show EMPTY", 2, "BackPlotX™ Show Utility", 4096)
+                    CreateObject("WScript.Shell").Popup("Formatted by <" & cl1 & ">" & vbCrLf & vbCrLf & "Show EMPTY", 2, "BackPlotX™ Show Utility", 4096)
                 End If
             End If
 
@@ -451,7 +439,7 @@ Module main
 
         Catch ex As Exception
             ErrorLevel = 6
-            CreateObject("WScript.Shell").Popup("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "BackplotX Exception" & vbCrLf & "Line" & Str(lineLocate) & vbCrLf & "Parse" & Str(ErrorTask), 3, "BackPlotX™", 4096)
+            CreateObject("WScript.Shell").Popup("Formatted by <" & cl1 & ">" & vbCrLf & vbCrLf & "BackplotX Exception" & vbCrLf & "Line" & Str(lineLocate) & vbCrLf & "Parse" & Str(ErrorTask), 3, "BackPlotX™", 4096)
             FileClose(1)
             Application.Exit()
         End Try
@@ -460,9 +448,9 @@ Module main
         ' message loop runs. ErrorLevel 6 then selects the failure message.
         If InStr(CfgReader.CustomID, "DEBUGX") > 0 Then
             If ErrorLevel <> 6 Then
-                CreateObject("WScript.Shell").Popup("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "COMPLETED SUCCESSFULLY", 1, "BackPlotX™ ", 4096)
+                CreateObject("WScript.Shell").Popup("Formatted by <" & cl1 & ">" & vbCrLf & vbCrLf & "COMPLETED SUCCESSFULLY", 1, "BackPlotX™ ", 4096)
             Else
-                CreateObject("WScript.Shell").Popup("Formatted by <" & CStr(cl1) & ">" & vbCrLf & vbCrLf & "COMPLETED NOT SUCCESSFULL", 2, "BackPlotX™ ", 4096)
+                CreateObject("WScript.Shell").Popup("Formatted by <" & cl1 & ">" & vbCrLf & vbCrLf & "COMPLETED NOT SUCCESSFULL", 2, "BackPlotX™ ", 4096)
             End If
             FileClose(1)
             Application.Exit()
@@ -475,9 +463,7 @@ Module main
         For Each editorKey In {"Software\editNC11\backplot", "Software\editNC12\backplot"}
             My.Computer.Registry.CurrentUser.OpenSubKey(editorKey)?.Flush()
         Next
-        Dim procs() As Process
-        procs = {Process.GetCurrentProcess()}
-        procs(0).Kill()
+        Process.GetCurrentProcess().Kill()
         Application.Exit()
 
     End Sub
