@@ -86,11 +86,9 @@ Module CfgReader
     Public Sub CfgParse(ByVal value As Object)
         'converts *.cfg file to all rule types
         Dim sr() As String      'substrings parsed portion of cfgline
-        Dim sr2() As String
-        Dim cfgline As String
         ' Only ". " and "? " split, so decimals such as "4.3" stay whole.
         Dim splitdelimiter() As String = {". ", "? "}  '6/22/23 - added insert(s) to change delimiters in CfgV13.0.
-        Dim i As Integer, ii As Integer, tcnt As Integer
+        Dim i As Integer, tcnt As Integer
         Dim cfgln As String, cfgln1 As String
 
         'get a config line
@@ -178,8 +176,8 @@ REDOSWITCH:
                 ' default. Its three sections cover positive, negative and zero: 1.5 shows as
                 ' "1.5" and 0 as "0".
                 If charformat(cfgnum) = Nothing Then
-                    charformat(CInt(cfgnum)) = "######.######;-######.######;0"
-                    charformat2(CInt(cfgnum)) = charformat(CInt(cfgnum))
+                    charformat(cfgnum) = "######.######;-######.######;0"
+                    charformat2(cfgnum) = charformat(cfgnum)
                 End If
             Case 27 To 36            'first char math replacements
                 'string conversion rules
@@ -352,18 +350,18 @@ REDOSWITCH:
                 'regular expression search & replace macros
                 rscnt1 = rscnt1 + 1
                 ' The slot is cfgnum - 99, so 100 maps to 1 and 499 to 400.
-                regexstr(CInt(cfgnum - 100 + 1)) = ""
-                regexreplace(CInt(cfgnum - 100 + 1)) = ""
+                regexstr(cfgnum - 100 + 1) = ""
+                regexreplace(cfgnum - 100 + 1) = ""
                 If cfgnum >= 100 And cfgnum <= 499 And InStr(cfgln, ".") < 6 And
                     InStr(cfgln, "?") And cfgstring <> "" Then 'remove crap from table (1st five lines)
                     cfgstring = Trim(cfgstring)
                     ' Splits at the first comma, so the pattern cannot hold a comma but the
                     ' replacement can. With no comma the replacement is Nothing.
                     i = InStr(cfgstring, ",")
-                    If i Then regexreplace(CInt(cfgnum - 100 + 1)) = Trim(Right(cfgstring, Len(cfgstring) - i))
-                    If i Then regexstr(CInt(cfgnum - 100 + 1)) = Trim(Left(cfgstring, i - 1))
-                    If i = 0 Then regexstr(CInt(cfgnum - 100 + 1)) = Trim(cfgstring)
-                    If i = 0 Then regexreplace(CInt(cfgnum - 100 + 1)) = Nothing
+                    If i Then regexreplace(cfgnum - 100 + 1) = Trim(Right(cfgstring, Len(cfgstring) - i))
+                    If i Then regexstr(cfgnum - 100 + 1) = Trim(Left(cfgstring, i - 1))
+                    If i = 0 Then regexstr(cfgnum - 100 + 1) = Trim(cfgstring)
+                    If i = 0 Then regexreplace(cfgnum - 100 + 1) = Nothing
                 End If
             Case 500 To 699
                 'string substitutions
@@ -374,10 +372,10 @@ REDOSWITCH:
                     i = InStr(cfgstring, ",")
                     ' Maps 500 to 699 onto slots 1 to 200. Slots are not cleared first, so an
                     ' empty value keeps the earlier entry.
-                    If i Then ReplaceS(CInt(cfgnum - 500 + 1)) = Trim(Right(cfgstring, Len(cfgstring) - i))
-                    If i Then FindS(CInt(cfgnum - 500 + 1)) = Trim(Left(cfgstring, i - 1))
-                    If i = 0 Then FindS(CInt(cfgnum - 500 + 1)) = Trim(cfgstring)
-                    If i = 0 Then ReplaceS(CInt(cfgnum - 500 + 1)) = Nothing
+                    If i Then ReplaceS(cfgnum - 500 + 1) = Trim(Right(cfgstring, Len(cfgstring) - i))
+                    If i Then FindS(cfgnum - 500 + 1) = Trim(Left(cfgstring, i - 1))
+                    If i = 0 Then FindS(cfgnum - 500 + 1) = Trim(cfgstring)
+                    If i = 0 Then ReplaceS(cfgnum - 500 + 1) = Nothing
                 End If
             Case 700 To 899
                 'string suppression rules
@@ -386,7 +384,7 @@ REDOSWITCH:
                     InStr(cfgln, "?") And cfgstring <> "" Then 'remove crap from table (1st five lines)
                     cfgstring = Trim(cfgstring)
                     ' Keeps the whole trimmed value; 700 to 899 map onto slots 1 to 200.
-                    If cfgstring <> "" Then SSStr(CInt(cfgnum - 700 + 1)) = Trim(Right(cfgstring, Len(cfgstring)))
+                    If cfgstring <> "" Then SSStr(cfgnum - 700 + 1) = Trim(Right(cfgstring, Len(cfgstring)))
                 End If
             Case 1000
                 'ARC OVERRIDE SETTING IN EDITNC
