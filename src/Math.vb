@@ -250,7 +250,6 @@ Module Math
         Dim angle As Double 'same as the parser.vb angle
         Dim radius_eq As Double
         Dim xdpth As Double
-        Dim ydpth As Double
         Dim xdist As Double
         Dim ydist As Double
         Dim zdist As Double
@@ -258,8 +257,6 @@ Module Math
         Dim ydptr As Double
         Dim zdptr As Double
 
-        Dim xdepthStr As String
-        Dim ydepthStr As String
         ' This runs only with a plane flag and gboolean(2) or gboolean(3) set. Otherwise every
         ' Parse field keeps its previous value.
         If (gboolean(17) And (gboolean(2) Or gboolean(3))) Then
@@ -268,7 +265,7 @@ Module Math
 
             chord = Val(Dist(Val(xvalue), Val(yvalue), Val(xvalueold), Val(yvalueold)))
 
-            Global.BackplotX.Parse.chord = chord
+            Parse.chord = chord
 
             dx = System.Math.Abs((Val(xvalue) - Val(xvalueold)))
             dy = System.Math.Abs((Val(yvalue) - Val(yvalueold)))
@@ -443,7 +440,7 @@ Module Math
 
             chord = Val(Dist(Val(xvalue), Val(zvalue), Val(xvalueold), Val(zvalueold)))
 
-            Global.BackplotX.Parse.chord = chord
+            Parse.chord = chord
 
             dx = System.Math.Abs((Val(xvalue) - Val(xvalueold)))
             dy = System.Math.Abs((Val(zvalue) - Val(zvalueold)))
@@ -593,7 +590,7 @@ Module Math
 
             chord = Val(Dist(Val(yvalue), Val(zvalue), Val(yvalueold), Val(zvalueold)))
 
-            Global.BackplotX.Parse.chord = chord
+            Parse.chord = chord
 
             dx = System.Math.Abs((Val(yvalue) - Val(yvalueold)))
             dy = System.Math.Abs((Val(zvalue) - Val(zvalueold)))
