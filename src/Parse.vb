@@ -1,4 +1,4 @@
-Partial Module Parse
+Module Parse
     ''' <summary>
     ''' Value type, copied on assignment; Dim fields here are Public, defaulting to zero.
     ''' </summary>
